@@ -112,7 +112,7 @@ Partial Public Module GlobalMethods
                 ' per document, instead of being collected in a list as the Parse methods do; the
                 ' message goes in as exc, the label as cmt and typ, and the No_Image event type as
                 ' text as sec.
-                Call GlobalMethods.WriteConversionLog(CType(docID, Integer), docnum, String.Empty, String.Empty, "This document does not have a converted image.", String.Empty, "No Image Converted", CType(GlobalMethods.EventType.No_Image, String), "No Image Converted")
+                Call GlobalMethods.WriteConversionLog(CType(docID, Integer), docnum, String.Empty, String.Empty, "This document does not have a converted image.", String.Empty, "No Image Converted", GlobalMethods.EventType.No_Image.ToString(), "No Image Converted")
 
                 totalDocs += 1
                 status.UpdateStatus(String.Format("Checking Doc {0}({1}) for images ", docnum, docID), False)
@@ -341,8 +341,8 @@ Partial Public Module GlobalMethods
         If Not String.IsNullOrEmpty(value) Then
             ' Cleaner.cleanText runs first and may add its own entries to logs.
             retVal = Cleaner.cleanText(value, logs, logTemplate)
-            ' The limit is checked against the original value's length, and only an over-long
-            ' value returns the cleaned text. With fieldLimit 5 and "ABCDEFG", the first five
+            ' The limit is checked against the original value's length, and the cleaned text is
+            ' returned, cut when over-long. With fieldLimit 5 and "ABCDEFG", the first five
             ' cleaned characters are kept, "ABCDE" if cleaning changed nothing, and a Truncation
             ' entry records both the old and the new text.
             If value.Length > fieldLimit Then
@@ -356,10 +356,6 @@ Partial Public Module GlobalMethods
                     Dim exc As New ArgumentException(String.Format("Value Too Long" & value & " error trying to truncate value.", fieldName), "sourceText", ex)
                     logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Value Too Long", exc, String.Empty, value, EventType.Truncation))
                 End Try
-            Else
-                ' A value within the limit is returned as it was passed in, not as the cleaned
-                ' text.
-                retVal = value
             End If
         End If
 

@@ -738,7 +738,7 @@ Partial Public Class frmMain
 
 
     Private Sub btnTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-
+        SetTestVaribleValues()
     End Sub
 
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -834,7 +834,7 @@ Module modMain
         Dim sSrcSQL As String = String.Empty
         Dim objSrcCmd
         Dim adpSrc
-        Dim dr As OleDbDataReader
+        Dim dr
 
         ' The provider follows the source-type radio. The command and adapter are late-bound
         ' Objects so that one code path serves both OLE DB and ODBC.
@@ -1319,7 +1319,7 @@ Module modMain
         Dim sDocLogs As New List(Of ConversionStorage.Domain.ConversionLog)
         Dim sDocLog As New ConversionStorage.Domain.ConversionLog
         Dim objSrcCmd, objSrcCmd1, adpSrc
-        Dim objDr As OleDb.OleDbDataReader
+        Dim objDr
         Dim sSQL As String = String.Empty
         Dim sSrcSQL As String
         Dim iRecCount As Integer = 0
@@ -1636,9 +1636,9 @@ Module modMain
                 If sDocDate.Length = 6 Then
                     sDocDate = "19" & sDocDate
                 ElseIf sDocDate.Length <> 8 Then
-                    ConversionLogWriter.logErrorMessages("ReturnDate", GlobalMethods.EventType.Invalid_Entry.ToString().Replace("_", " "),
-                                                         "Invalid Return Date", "Invalid Return Date using new value",
-                                                         "ReturnDate: " & sDocDate, "", logsList, sectionLog)
+                    ConversionLogWriter.logErrorMessages("DocDate", GlobalMethods.EventType.Invalid_Entry.ToString().Replace("_", " "),
+                                                         "Invalid Doc Date", "Invalid Doc Date using new value",
+                                                         "DocDate: " & sDocDate, "", logsList, sectionLog)
                     sDocDate = ""
                 End If
 
@@ -2179,7 +2179,7 @@ Module modMain
         objDestCmd.Dispose()
     End Sub
     ''' <summary>
-    ''' Builds one legal description. The DocID comes from GetDocID on the link key, and the city
+    ''' Builds one legal description. The DocID comes from GetKeyId on the link key, and the city
     ''' and subdivision IDs come from code lookups. Block, lot, township, range, section, abstract
     ''' number, survey name, three custom fields, notes and page then go through LegalsValidator.
     ''' Exceptions go to ConversionLogWriter.LogException under the Legals section with the link
@@ -2200,9 +2200,9 @@ Module modMain
             sDocLinkKey = GlobalMethods.GetDataField(dataReader, legalDocKeyField)
             status.UpdateStatus("Converting legals for doc link " & sDocLinkKey, False)
 
-            ' The DocID comes from GetDocID with the link key alone, unlike the update path in
-            ' ProcessDocumentRecords, which also passes a department.
-            iDocID = GlobalMethods.GetDocID(sqlDestConnection, sDocLinkKey)
+            ' The DocID comes from the ConversionKey stored for the link key, as for parties,
+            ' related docs and images.
+            iDocID = GlobalMethods.GetKeyId(sqlDestConnection, sDocLinkKey)
             lValidator.setDocID(iDocID)
             lValidator.setCityID(GlobalMethods.GetCityIDByCode(sqlDestConnection,
                                             GlobalMethods.GetDataField(dataReader, legalCityField)))
@@ -2674,9 +2674,10 @@ Module modMain
                 Dim bmpImage As Bitmap
                 Dim frameCount As Integer
 
-                ' Bitmap.FromFile keeps the file open until Dispose. The split branch disposes the
-                ' bitmap before deleting the original.
-                bmpImage = Bitmap.FromFile(sImagePath & sImageFile)
+                ' The image is read through a stream over the file's bytes, so no file stays open and
+                ' GDI+ gets no backslash path. The split branch disposes the bitmap before deleting
+                ' the original.
+                bmpImage = Bitmap.FromStream(New MemoryStream(System.IO.File.ReadAllBytes(sImagePath & sImageFile)))
                 ' The frame count along the page dimension separates single-page from multi-page
                 ' TIFFs.
                 frameCount = bmpImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
@@ -2708,7 +2709,7 @@ Module modMain
                         validatedImageSplit = imageValidatorSplit.Validate
 
                         If Not IsNothing(validatedImageSplit) Then
-                            SetAndMoveImages(validatedImageSplit, sImagePath & sImageFile, destPath & docRelativePath, sqlDestConnection, copyMoveType)
+                            SetAndMoveImages(validatedImageSplit, sImagePath, destPath & docRelativePath, sqlDestConnection, copyMoveType)
                         End If
                     Next
                     bmpImage.Dispose()
@@ -2722,7 +2723,7 @@ Module modMain
                 Else
 
                     ' Set images and move them to the final location
-                    SetAndMoveImages(validatedImage, sImagePath & sImageFile, destPath & docRelativePath, sqlDestConnection, copyMoveType)
+                    SetAndMoveImages(validatedImage, sImagePath, destPath & docRelativePath, sqlDestConnection, copyMoveType)
 
                 End If
             End If
