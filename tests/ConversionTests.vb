@@ -19,7 +19,10 @@ Public Class ConversionTests
         "CREATE TABLE Properties (Key text, Plat text, Block text, GovUnit text, Town text, Range text, Section text, Parcel text);" &
         "INSERT INTO Properties VALUES ('K1', 'P7', '3', '4', '101', '52', '12', '77');" &
         "CREATE TABLE Referrals (Key text, Book text, Page text);" &
-        "INSERT INTO Referrals VALUES ('K2', '12', '34');"
+        "INSERT INTO Referrals VALUES ('K2', '12', '34');" &
+        "CREATE TABLE Customers (Name text, Address1 text, Address2 text, City text, State text, Zip text, Phone text, Fax text, EMail text," &
+        " Contact text, CreditCustomer text, DebitCustomer text, CustomerCode text);" &
+        "INSERT INTO Customers VALUES ('ACME TITLE', '5 OAK ST', '', 'PIERRE', 'SD', '57501', '555-1000', '', 'a@acme.test', 'ANN', 'Y', 'N', 'C-9');"
 
     <Fact>
     Public Sub ConvertsEachSectionOfAnOleSourceAndLogsItsProblems()
@@ -27,13 +30,15 @@ Public Class ConversionTests
         ws.SourceDatabase(OleSource)
         Workspace.MainWindow.SetOLEVariables()
         modMain.instrumentNameField = "CODE"
-        For Each box In {Workspace.MainWindow.chkInst, Workspace.MainWindow.chkDocs, Workspace.MainWindow.chkNames, Workspace.MainWindow.chkLegal, Workspace.MainWindow.chkRelated}
+        modMain.customersTable = "Customers"
+        For Each box In {Workspace.MainWindow.chkInst, Workspace.MainWindow.chkCust, Workspace.MainWindow.chkDocs, Workspace.MainWindow.chkNames, Workspace.MainWindow.chkLegal, Workspace.MainWindow.chkRelated}
             box.Checked = True
         Next
 
-        Workspace.AnsweringMessageBoxes(Sub() Workspace.MainWindow.Convert())
+        Assert.Equal({"Conversion complete!"}, Workspace.AnsweringMessageBoxes(Sub() Workspace.MainWindow.Convert()))
 
         Assert.Equal(5L, ws.Scalar("SELECT COUNT(*) FROM Instruments"))
+        Assert.Equal("ACME TITLE|PIERRE|True|False|C-9", String.Join("|", ws.Rows("SELECT Name, City, Credit, Debit, ExternalID FROM Customers").Rows(0).ItemArray))
         Dim docs = ws.Rows("SELECT d.DocNumber, d.ReturnAdd1, d.ReturnCity, d.ReturnState, d.ReturnZip, i.InstrumentCode, di.Book, di.Page FROM Documents d " &
                            "JOIN DocumentInstruments di ON di.DocID = d.DocID JOIN Instruments i ON i.InstrumentID = di.InstrumentID ORDER BY d.DocNumber")
         Assert.Equal(2, docs.Rows.Count)
@@ -44,12 +49,10 @@ Public Class ConversionTests
         Assert.Equal("1998-100", ws.Scalar("SELECT d.DocNumber FROM Legals l JOIN Documents d ON d.DocID = l.DocID"))
         Assert.Equal("12|34", String.Join("|", ws.Rows("SELECT RelatedBook, RelatedPage FROM RelatedDocuments").Rows(0).ItemArray))
 
-        ' The second document has no return date: its empty date is logged as the document's.
-        Dim logged = ws.Rows("SELECT DocNumber, ConversionSection, Type FROM ConversionLog WHERE Type NOT LIKE 'Start%' AND Type NOT LIKE 'End%'")
-        Assert.NotEmpty(logged.Rows)
-        For Each row As DataRow In logged.Rows
-            Assert.False(IsDBNull(row("ConversionSection")))
-        Next
+        ' The one problem of the run: the second document's return date is empty.
+        Assert.Equal("1998-101|Documents|Invalid Entry|Invalid Return Date: Invalid Return Date using new value|ReturnDate: |2",
+                     String.Join("|", ws.Rows("SELECT DocNumber, ConversionSection, Type, Comment, OriginalValue, DocID FROM ConversionLog " &
+                                              "WHERE Type NOT LIKE 'Start%' AND Type NOT LIKE 'End%'").Rows.Cast(Of DataRow).Single().ItemArray))
     End Sub
 End Class
 
