@@ -51,6 +51,17 @@ Namespace Global.ConversionStorage
         End Sub
 
         ''' <summary>
+        ''' Sets the columns of column name, value pairs on the row whose keyColumn is keyValue.
+        ''' </summary>
+        Private Shared Sub Update(ByVal table As String, ByVal keyColumn As String, ByVal keyValue As Object, ByVal ParamArray pairs() As Object)
+            Dim assignments As New List(Of String)
+            For i As Integer = 0 To pairs.Length - 2 Step 2
+                assignments.Add(pairs(i) & " = @" & pairs(i))
+            Next
+            Query("UPDATE " & table & " SET " & String.Join(", ", assignments) & " WHERE " & keyColumn & " = @" & keyColumn, pairs.Concat({keyColumn, keyValue}).ToArray())
+        End Sub
+
+        ''' <summary>
         ''' The first row of rows as a T, each property read from the column of its name; Nothing
         ''' when there is no row.
         ''' </summary>
@@ -120,17 +131,10 @@ Namespace Global.ConversionStorage
 
         Public Class Documents
             ''' <summary>
-            ''' Stores a new document. DocNumberPadded is the number padded with zeros to 20
-            ''' characters, so that text order follows numeric order.
+            ''' Stores a new document.
             ''' </summary>
             Public Shared Sub StoreDocument(ByVal document As Domain.Document)
-                Insert("Documents", "DocNumber", document.DocNumber, "DocNumberPadded", (document.DocNumber & "").PadLeft(20, "0"c), "DepartmentID", document.DepartmentID,
-                       "RecordDateTime", document.RecordDateTime, "DocumentDate", document.DocumentDate, "ReceivedFrom", document.ReceivedFrom,
-                       "DateReturned", document.DateReturned, "ReturnTo", document.ReturnTo, "ReturnAdd1", document.ReturnAdd1,
-                       "ReturnAdd2", document.ReturnAdd2, "ReturnCity", document.ReturnCity, "ReturnState", document.ReturnState,
-                       "ReturnZip", document.ReturnZip, "Pages", document.Pages, "FilingFee", document.FilingFee,
-                       "Consideration", document.Consideration, "MortgageAmount", document.MortgageAmount, "Notes", document.Notes,
-                       "eRecorded", document.eRecorded, "Paid", document.Paid, "ReceiptID", document.ReceiptID)
+                Insert("Documents", DocumentColumns(document))
             End Sub
 
             ''' <summary>
@@ -143,21 +147,24 @@ Namespace Global.ConversionStorage
             End Function
 
             ''' <summary>
+            ''' The document's columns as name, value pairs. DocNumberPadded is the number padded with
+            ''' zeros to 20 characters, so that text order follows numeric order.
+            ''' </summary>
+            Private Shared Function DocumentColumns(ByVal document As Domain.Document) As Object()
+                Return {"DocNumber", document.DocNumber, "DocNumberPadded", (document.DocNumber & "").PadLeft(20, "0"c), "DepartmentID", document.DepartmentID,
+                        "RecordDateTime", document.RecordDateTime, "DocumentDate", document.DocumentDate, "ReceivedFrom", document.ReceivedFrom,
+                        "DateReturned", document.DateReturned, "ReturnTo", document.ReturnTo, "ReturnAdd1", document.ReturnAdd1,
+                        "ReturnAdd2", document.ReturnAdd2, "ReturnCity", document.ReturnCity, "ReturnState", document.ReturnState,
+                        "ReturnZip", document.ReturnZip, "Pages", document.Pages, "FilingFee", document.FilingFee,
+                        "Consideration", document.Consideration, "MortgageAmount", document.MortgageAmount, "Notes", document.Notes,
+                        "eRecorded", document.eRecorded, "Paid", document.Paid, "ReceiptID", document.ReceiptID}
+            End Function
+
+            ''' <summary>
             ''' Writes every value of the document back to its row, found by DocID.
             ''' </summary>
             Public Shared Sub UpdateDocument(ByVal document As Domain.Document)
-                Query("UPDATE Documents SET DocNumber = @DocNumber, DocNumberPadded = @DocNumberPadded, DepartmentID = @DepartmentID, " &
-                      "RecordDateTime = @RecordDateTime, DocumentDate = @DocumentDate, ReceivedFrom = @ReceivedFrom, DateReturned = @DateReturned, " &
-                      "ReturnTo = @ReturnTo, ReturnAdd1 = @ReturnAdd1, ReturnAdd2 = @ReturnAdd2, ReturnCity = @ReturnCity, ReturnState = @ReturnState, " &
-                      "ReturnZip = @ReturnZip, Pages = @Pages, FilingFee = @FilingFee, Consideration = @Consideration, MortgageAmount = @MortgageAmount, " &
-                      "Notes = @Notes, eRecorded = @eRecorded, Paid = @Paid, ReceiptID = @ReceiptID WHERE DocID = @DocID",
-                      "DocNumber", document.DocNumber, "DocNumberPadded", (document.DocNumber & "").PadLeft(20, "0"c), "DepartmentID", document.DepartmentID,
-                      "RecordDateTime", document.RecordDateTime, "DocumentDate", document.DocumentDate, "ReceivedFrom", document.ReceivedFrom,
-                      "DateReturned", document.DateReturned, "ReturnTo", document.ReturnTo, "ReturnAdd1", document.ReturnAdd1,
-                      "ReturnAdd2", document.ReturnAdd2, "ReturnCity", document.ReturnCity, "ReturnState", document.ReturnState,
-                      "ReturnZip", document.ReturnZip, "Pages", document.Pages, "FilingFee", document.FilingFee,
-                      "Consideration", document.Consideration, "MortgageAmount", document.MortgageAmount, "Notes", document.Notes,
-                      "eRecorded", document.eRecorded, "Paid", document.Paid, "ReceiptID", document.ReceiptID, "DocID", document.DocID)
+                Update("Documents", "DocID", document.DocID, DocumentColumns(document))
             End Sub
         End Class
 
@@ -175,9 +182,8 @@ Namespace Global.ConversionStorage
             End Function
 
             Public Shared Sub UpdateDocumentInstrument(ByVal docInstrument As Domain.DocumentInstrument)
-                Query("UPDATE DocumentInstruments SET DocID = @doc, InstrumentID = @instrument, Book = @book, Page = @page WHERE DocInstrumentID = @id",
-                      "doc", docInstrument.DocID, "instrument", docInstrument.InstrumentId, "book", docInstrument.Book, "page", docInstrument.Page,
-                      "id", docInstrument.DocInstrumentID)
+                Update("DocumentInstruments", "DocInstrumentID", docInstrument.DocInstrumentID, "DocID", docInstrument.DocID, "InstrumentID", docInstrument.InstrumentId,
+                       "Book", docInstrument.Book, "Page", docInstrument.Page)
             End Sub
         End Class
 
