@@ -525,7 +525,7 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Writes one line into ConversionLog.txt. Does nothing when no run has the file open.
+    ''' Writes one line into ConversionLog.txt, which Convert opens for the run.
     ''' </summary>
     Public Sub WriteLogEntry(ByVal text As String)
         mLogFileStreemWriter.WriteLine(text)
