@@ -51,14 +51,21 @@ Partial Public Module GlobalMethods
     Public SharedConnection As SqlClient.SqlConnection
 
     ''' <summary>
-    ''' Runs sql on con with the parameters given as name, value pairs (Nothing is sent as NULL) and
-    ''' returns the first column of the first row, Nothing when there is no row.
+    ''' A command for sql on con with the parameters given as name, value pairs (Nothing is sent as NULL).
     ''' </summary>
-    Private Function DestValue(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray pairs() As Object) As Object
+    Private Function DestCommand(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray pairs() As Object) As SqlClient.SqlCommand
         Dim cmd As New SqlClient.SqlCommand(sql, con)
         For i As Integer = 0 To pairs.Length - 2 Step 2
             cmd.Parameters.AddWithValue(pairs(i), If(pairs(i + 1), DBNull.Value))
         Next
+        Return cmd
+    End Function
+
+    ''' <summary>
+    ''' Runs DestCommand and returns the first column of the first row, Nothing when there is no row.
+    ''' </summary>
+    Private Function DestValue(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray pairs() As Object) As Object
+        Dim cmd As SqlClient.SqlCommand = DestCommand(con, sql, pairs)
         DestValue = cmd.ExecuteScalar
         cmd.Dispose()
     End Function

@@ -4,14 +4,9 @@ Partial Public Module GlobalMethods
     ''' The rows of sql on con, with the parameters given as name, value pairs.
     ''' </summary>
     Private Function ReportRows(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray pairs() As Object) As DataTable
-        Dim cmd As New SqlClient.SqlCommand(sql, con)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            cmd.Parameters.AddWithValue(pairs(i), pairs(i + 1))
-        Next
         Dim rows As New DataTable
-        Dim adapter As New SqlClient.SqlDataAdapter(cmd)
+        Dim adapter As New SqlClient.SqlDataAdapter(DestCommand(con, sql, pairs))
         adapter.Fill(rows)
-        cmd.Dispose()
         Return rows
     End Function
 
