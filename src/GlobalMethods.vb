@@ -325,8 +325,8 @@ Partial Public Module GlobalMethods
 
     ''' <summary>
     ''' Checks a string for a length greater than the limit set by the field in SQL
-    ''' If the string value is empty or shorter than the limit, it returns the original string
-    ''' If the string is longer than the field limit, it returns the first [fieldLimit] characters from the string. 
+    ''' If the string value is empty or shorter than the limit, it returns the cleaned string
+    ''' If the string is longer than the field limit, it returns the first [fieldLimit] characters from the cleaned string. 
     ''' </summary>
     ''' <param name="value">string to check</param>
     ''' <param name="fieldName">name of the field being examined</param>
