@@ -52,7 +52,7 @@ Public Class Workspace
     End Sub
 
     Public Shared Function RepoRoot() As String
-        Dim dir As IO.DirectoryInfo = New IO.FileInfo(GetType(Workspace).Assembly.Location).Directory
+        Dim dir As IO.DirectoryInfo = New IO.FileInfo(New Uri(GetType(Workspace).Assembly.CodeBase).LocalPath).Directory
         Do Until New IO.FileInfo(IO.Path.Combine(dir.FullName, "stubs", "Destination.sql")).Exists
             dir = dir.Parent
         Loop
