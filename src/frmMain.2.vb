@@ -223,7 +223,7 @@ Partial Public Class frmMain
     Public Sub setODBCLookUpVariables()
         instrumentsTable = ""
         instrumentCodeField = "Code"
-        instrumentNameField = "Description"
+        instrumentNameField = "Code"
         subdivisionsTable = ""
         subdivNameField = ""
         subdivCodeField = ""

@@ -294,7 +294,7 @@ Partial Public Class frmMain
         ' part of a table name in SQL.
         instrumentsTable = "[Codes-Docs]"
         instrumentCodeField = "Code"
-        instrumentNameField = "Description"
+        instrumentNameField = "Code"
         ' The subdivision and customer names are left empty in this set.
         subdivisionsTable = ""
         subdivNameField = ""

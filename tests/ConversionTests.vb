@@ -29,7 +29,6 @@ Public Class ConversionTests
         Dim ws As New Workspace
         ws.SourceDatabase(OleSource)
         Workspace.MainWindow.SetOLEVariables()
-        modMain.instrumentNameField = "CODE"
         modMain.customersTable = "Customers"
         For Each box In {Workspace.MainWindow.chkInst, Workspace.MainWindow.chkCust, Workspace.MainWindow.chkDocs, Workspace.MainWindow.chkNames, Workspace.MainWindow.chkLegal, Workspace.MainWindow.chkRelated}
             box.Checked = True

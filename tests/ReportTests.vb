@@ -56,7 +56,6 @@ Public Class ReportTests
         Dim ws As New Workspace
         ws.SourceDatabase(ConversionTests.OleSource)
         Workspace.MainWindow.SetOLEVariables()
-        modMain.instrumentNameField = "CODE"
         Workspace.MainWindow.chkInst.Checked = True
         Workspace.MainWindow.chkDocs.Checked = True
         Workspace.AnsweringMessageBoxes(Sub() Workspace.MainWindow.Convert())
