@@ -208,17 +208,18 @@ Partial Public Module GlobalMethods
     End Sub
 
     ''' <summary>
-    ''' Sets the amount on the receipt items of that receipt and document.
+    ''' Sets the amount and instrument on the document's fee on that receipt, as InsertFees wrote it.
     ''' </summary>
     Public Sub UpdateConvertedReceiptItems(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer, ByVal receiptID As Integer, ByVal instrumentID As Integer, ByVal amount As Decimal)
-        DestValue(con, "UPDATE ReceiptItems SET Amount = @amount WHERE ReceiptID = @receipt AND DocID = @doc", "@amount", amount, "@receipt", receiptID, "@doc", docID)
+        DestValue(con, "UPDATE Fees SET Amount = @amount, InstrumentID = @instrument WHERE ReceiptID = @receipt AND DocID = @doc",
+                  "@amount", amount, "@instrument", instrumentID, "@receipt", receiptID, "@doc", docID)
     End Sub
 
     ''' <summary>
-    ''' Sets the amount on the transactions of that receipt and document.
+    ''' Sets the amount on the document's receipt.
     ''' </summary>
     Public Sub UpdateConvertedTransactions(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer, ByVal receiptID As Integer, ByVal amount As Decimal)
-        DestValue(con, "UPDATE Transactions SET Amount = @amount WHERE ReceiptID = @receipt AND DocID = @doc", "@amount", amount, "@receipt", receiptID, "@doc", docID)
+        DestValue(con, "UPDATE Receipts SET Amount = @amount WHERE ReceiptID = @receipt", "@amount", amount, "@receipt", receiptID)
     End Sub
 
     ''' <summary>

@@ -1825,7 +1825,7 @@ Module modMain
 
                     ' Write to receipt record in case they are building volume
                     If paid > 0 Then
-                        ' Receipt items and transactions are updated against the receipt already
+                        ' The fee and the receipt are updated against the receipt already
                         ' on the stored document, and only when this row carries a positive
                         ' payment.
                         GlobalMethods.UpdateConvertedReceiptItems(sqlDestConnection, iDocID, documentToUpdate.ReceiptID, updateDocInstVo.InstrumentId, paid)

@@ -22,8 +22,6 @@ CREATE TABLE DocumentInstruments (DocInstrumentID INTEGER PRIMARY KEY AUTOINCREM
     Book varchar(30) COLLATE NOCASE, Page varchar(10) COLLATE NOCASE);
 CREATE TABLE Receipts (ReceiptID INTEGER PRIMARY KEY AUTOINCREMENT, ReceiptNumber varchar(20) COLLATE NOCASE,
     ReceiptDateTime datetime, CreateDateTime datetime, Amount money);
-CREATE TABLE ReceiptItems (ReceiptItemID INTEGER PRIMARY KEY AUTOINCREMENT, ReceiptID int, DocID int, InstrumentID int, Amount money);
-CREATE TABLE Transactions (TransactionID INTEGER PRIMARY KEY AUTOINCREMENT, ReceiptID int, DocID int, Amount money);
 CREATE TABLE Fees (FeeID INTEGER PRIMARY KEY AUTOINCREMENT, ReceiptID int, DocID int, InstrumentID int, DepartmentID int, Amount money);
 CREATE TABLE EventLogs (EventLogID INTEGER PRIMARY KEY AUTOINCREMENT, DocID int, DocNumber varchar(20) COLLATE NOCASE,
     EventTypeID int, UserID int, EventDateTime datetime);

@@ -69,14 +69,14 @@ Public Class DocumentRuleTests
     <Fact>
     Public Sub UpdateModeRewritesTheDocumentFoundByNumberAndDepartment()
         Dim ws As New Workspace
-        ws.SourceDatabase(ConversionTests.OleSource)
+        ws.SourceDatabase(ConversionTests.OleSource & "ALTER TABLE General ADD COLUMN Fee text; UPDATE General SET Fee = '1500' WHERE Key = 'K1';")
         Workspace.MainWindow.SetOLEVariables()
-        modMain.instrumentNameField = "CODE"
+        modMain.feeField = "Fee"
         Convert(Workspace.MainWindow.chkInst, Workspace.MainWindow.chkDocs)
         Dim docId = ws.Scalar("SELECT DocID FROM Documents WHERE DocNumber = '1998-100'")
         Workspace.Execute(ws.Destination, "INSERT INTO Documents (DocNumber, DepartmentID, ReturnAdd1) VALUES ('1998-100', 2, 'OTHER DEPT')")
 
-        ws.SourceDatabase("UPDATE General SET Address1 = '9 ELM ST', Address2 = '', Book = '13', Page = '40', Type = 'MTG' WHERE Key = 'K1';" &
+        ws.SourceDatabase("UPDATE General SET Address1 = '9 ELM ST', Address2 = '', Book = '13', Page = '40', Type = 'MTG', Fee = '2500' WHERE Key = 'K1';" &
                           "INSERT INTO General ([Doc#], Key, Type, RecDate, YEAR) VALUES ('1998-999', 'K9', 'WD', '0401', '1998');")
         Workspace.MainWindow.chkInst.Checked = False
         Workspace.MainWindow.radUpdateDocs.Checked = True
@@ -89,6 +89,10 @@ Public Class DocumentRuleTests
                      Text(ws, "SELECT d.DocID, d.ReturnAdd1, d.ReturnAdd2, d.ReturnCity, i.InstrumentCode, di.Book, di.Page FROM Documents d " &
                               "JOIN DocumentInstruments di ON di.DocID = d.DocID JOIN Instruments i ON i.InstrumentID = di.InstrumentID WHERE d.DocID = " & docId.ToString()))
         Assert.Equal(2L, ws.Scalar("SELECT COUNT(*) FROM DocumentInstruments"))
+        ' The receipt and the fee that add mode wrote follow the new payment and instrument.
+        Assert.Equal("25|25|25|MTG", Text(ws, "SELECT d.Paid, r.Amount, f.Amount, i.InstrumentCode FROM Documents d JOIN Receipts r ON r.ReceiptID = d.ReceiptID " &
+                                             "JOIN Fees f ON f.ReceiptID = r.ReceiptID AND f.DocID = d.DocID JOIN Instruments i ON i.InstrumentID = f.InstrumentID"))
+        Assert.Equal("1|1", Text(ws, "SELECT (SELECT COUNT(*) FROM Receipts), (SELECT COUNT(*) FROM Fees)"))
         Assert.Equal(1L, ws.Scalar("SELECT COUNT(*) FROM ConversionLog WHERE DocNumber = '1998-999' AND Comment = 'Unable to find document docId to do update'"))
     End Sub
 
