@@ -62,23 +62,28 @@ Public Class CustomersValidator
         mCustomer.ExternalID = value
     End Sub
 
-    ''' <summary>
-    ''' Reads the source's CreditCustomer text: "T", "Y", "True", "Yes" or "1" in any case give
-    ''' True; anything else, empty text included, gives False.
-    ''' </summary>
+    ''' <summary>Sets whether the customer is a credit customer, from the source's CreditCustomer text.</summary>
     Public Sub setCredit(ByVal value As String)
-        Select Case (value & "").Trim().ToUpperInvariant()
-            Case "T", "Y", "TRUE", "YES", "1"
-                mCustomer.Credit = True
-            Case Else
-                mCustomer.Credit = False
-        End Select
+        mCustomer.Credit = IsYes(value)
     End Sub
 
-    ''' <summary>Sets whether the customer is a debit customer.</summary>
-    Public Sub setDebit(ByVal value As Boolean)
-        mCustomer.Debit = value
+    ''' <summary>Sets whether the customer is a debit customer, from the source's DebitCustomer text.</summary>
+    Public Sub setDebit(ByVal value As String)
+        mCustomer.Debit = IsYes(value)
     End Sub
+
+    ''' <summary>
+    ''' Reads a source flag: "T", "Y", "True", "Yes" or "1" in any case give True; anything
+    ''' else, empty text included, gives False.
+    ''' </summary>
+    Private Shared Function IsYes(ByVal value As String) As Boolean
+        Select Case (value & "").Trim().ToUpperInvariant()
+            Case "T", "Y", "TRUE", "YES", "1"
+                Return True
+            Case Else
+                Return False
+        End Select
+    End Function
 
     ''' <summary>
     ''' Returns the customer.

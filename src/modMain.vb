@@ -1266,7 +1266,7 @@ Module modMain
             debit = GlobalMethods.GetDataField(dataReader, "DebitCustomer")
             log = New Domain.ConversionLog() With {.ConversionSection = GlobalMethods.ConversionSections.Customers.ToString()}
             debit = Cleaner.cleanText(debit, logs, log)
-            customerValidator.setDebit(False)
+            customerValidator.setDebit(debit)
             externalId = GlobalMethods.GetDataField(dataReader, "CustomerCode")
             log = New Domain.ConversionLog() With {.ConversionSection = GlobalMethods.ConversionSections.Customers.ToString()}
             externalId = Cleaner.cleanText(externalId, logs, log)
@@ -2533,6 +2533,12 @@ Module modMain
                 ProcessImages(objDr1, sqlDestConnection, objDestCmd, srcPath, destPath, copyMove, logs)
             Loop
             objDr1.Close()
+        End If
+
+        If logs.Any Then
+            'Store logs
+            ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End If
 
         objSrcCmd.Dispose()

@@ -22,7 +22,8 @@ Public Class ConversionTests
         "INSERT INTO Referrals VALUES ('K2', '12', '34');" &
         "CREATE TABLE Customers (Name text, Address1 text, Address2 text, City text, State text, Zip text, Phone text, Fax text, EMail text," &
         " Contact text, CreditCustomer text, DebitCustomer text, CustomerCode text);" &
-        "INSERT INTO Customers VALUES ('ACME TITLE', '5 OAK ST', '', 'PIERRE', 'SD', '57501', '555-1000', '', 'a@acme.test', 'ANN', 'Y', 'N', 'C-9');"
+        "INSERT INTO Customers VALUES ('ACME TITLE', '5 OAK ST', '', 'PIERRE', 'SD', '57501', '555-1000', '', 'a@acme.test', 'ANN', 'Y', 'N', 'C-9')," &
+        " ('BANK', '', '', '', '', '', '', '', '', '', 'N', 'yes', '');"
 
     <Fact>
     Public Sub ConvertsEachSectionOfAnOleSourceAndLogsItsProblems()
@@ -37,7 +38,8 @@ Public Class ConversionTests
         Assert.Equal({"Conversion complete!"}, Workspace.AnsweringMessageBoxes(Sub() Workspace.MainWindow.Convert()))
 
         Assert.Equal(5L, ws.Scalar("SELECT COUNT(*) FROM Instruments"))
-        Assert.Equal("ACME TITLE|PIERRE|True|False|C-9", String.Join("|", ws.Rows("SELECT Name, City, Credit, Debit, ExternalID FROM Customers").Rows(0).ItemArray))
+        Assert.Equal("ACME TITLE|PIERRE|True|False|C-9;BANK||False|True|",
+                     String.Join(";", ws.Rows("SELECT Name, City, Credit, Debit, ExternalID FROM Customers ORDER BY CustomerID").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))))
         Dim docs = ws.Rows("SELECT d.DocNumber, d.ReturnAdd1, d.ReturnCity, d.ReturnState, d.ReturnZip, i.InstrumentCode, di.Book, di.Page FROM Documents d " &
                            "JOIN DocumentInstruments di ON di.DocID = d.DocID JOIN Instruments i ON i.InstrumentID = di.InstrumentID ORDER BY d.DocNumber")
         Assert.Equal(2, docs.Rows.Count)

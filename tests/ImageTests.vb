@@ -4,9 +4,10 @@
 ''' </summary>
 Public Class ImageTests
     ' K1 (1998-100) is recorded 1998-03-15 and K2 (1998-101) 1998-03-16; gone.tif is never made.
+    ' a.tif's name holds a tab, which the conversion removes and logs.
     Private Const ImageIndex As String =
         "CREATE TABLE ImageIndex (Key text, File text, Page text);" &
-        "INSERT INTO ImageIndex VALUES ('K1', 'BOOK1\a.tif', '1'), ('K1', 'BOOK1\gone.tif', '2'), ('K2', 'BOOK1\b.tif', '1'), ('K2', 'BOOK1\three.tif', '2');"
+        "INSERT INTO ImageIndex VALUES ('K1', 'BOOK1\a" & vbTab & ".tif', '1'), ('K1', 'BOOK1\gone.tif', '2'), ('K2', 'BOOK1\b.tif', '1'), ('K2', 'BOOK1\three.tif', '2');"
 
     Private Shared ReadOnly Month As String = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.GetAbbreviatedMonthName(3)
 
@@ -69,6 +70,8 @@ Public Class ImageTests
                           "1998-101|K20003.tif|" & folder16 & "|3", "1998-101|K20004.tif|" & folder16 & "|4"},
                          ws.Rows("SELECT d.DocNumber, i.FileName, i.RelativePath, i.PageNumber FROM Images i JOIN Documents d ON d.DocID = i.DocID ORDER BY i.ImageID").
                              Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+            ' The tab in a.tif's name, logged once for the file name and once for its folder.
+            Assert.Equal("K1|Invalid Character|BOOK1\a.tif|1;K1|Invalid Character|BOOK1\a.tif|1", String.Join(";", ws.Rows("SELECT DocNumber, Type, NewValue, DocID FROM ConversionLog WHERE ConversionSection = 'Images' AND Type NOT LIKE 'Start%' AND Type NOT LIKE 'End%'").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))))
             Assert.Equal("1998-100|1;1998-101|4", String.Join(";", ws.Rows("SELECT DocNumber, Pages FROM Documents ORDER BY DocNumber").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))))
             ' Move takes every source file away, the multi-page original too; the copies keep them.
             If choice Is Workspace.MainWindow.radMove Then
