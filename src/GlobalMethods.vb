@@ -193,7 +193,7 @@ Partial Public Module GlobalMethods
                 End If
 
             Catch ex As Exception
-                Dim exc As New ArgumentException(String.Format("Invalid Date: " & sourceText & " could not be converted to a valid Date value.", fieldName), "sourceText", ex)
+                Dim exc As New ArgumentException(String.Format("Invalid Date: {1} could not be converted to a valid Date value.", fieldName, sourceText), "sourceText", ex)
                 ' The rejected text and logTemplate go to CreateLogEntry, and the result is added
                 ' to logs, the list in which the caller gathers entries for the current document.
                 logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Invalid Date", exc, String.Empty, sourceText, EventType.Invalid_Date))
@@ -226,7 +226,7 @@ Partial Public Module GlobalMethods
                 End If
 
             Catch ex As Exception
-                Dim exc As New ArgumentException(String.Format("Invalid DateTime: " & sourceText & " could not be converted to a valid DateTime value.", fieldName), "sourceText", ex)
+                Dim exc As New ArgumentException(String.Format("Invalid DateTime: {1} could not be converted to a valid DateTime value.", fieldName, sourceText), "sourceText", ex)
                 logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Invalid DateTime", exc, String.Empty, sourceText, EventType.Invalid_Date))
             End Try
         End If
@@ -255,7 +255,7 @@ Partial Public Module GlobalMethods
             ParseInteger = CInt(sourceText)
 
         Catch ex As Exception
-            Dim exc As New ArgumentException(String.Format("Invalid Integer: " & sourceText & " could not be converted to a valid integer value.", fieldName), "sourceText", ex)
+            Dim exc As New ArgumentException(String.Format("Invalid Integer: {1} could not be converted to a valid integer value.", fieldName, sourceText), "sourceText", ex)
             logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Invalid Integer", exc, String.Empty, sourceText, EventType.Invalid_Integer))
         End Try
         Return ParseInteger
@@ -281,7 +281,7 @@ Partial Public Module GlobalMethods
             ' out-of-range value throws and is logged, leaving Nothing.
             ParseDecimal = CDec(sourceText)
         Catch ex As Exception
-            Dim exc As New ArgumentException(String.Format("Invalid Decimal: " & sourceText & " could not be converted to a valid decimal value.", fieldName), "sourceText", ex)
+            Dim exc As New ArgumentException(String.Format("Invalid Decimal: {1} could not be converted to a valid decimal value.", fieldName, sourceText), "sourceText", ex)
             logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Invalid Decimal", exc, String.Empty, sourceText, EventType.Invalid_Decimal))
         End Try
         Return ParseDecimal
@@ -315,7 +315,7 @@ Partial Public Module GlobalMethods
             Else
                 ' There is no inner exception here because nothing was thrown; the entry records
                 ' the unmatched text.
-                Dim exc As New ArgumentException(String.Format("Invalid Boolean: " & sourceValue & " could not be converted to a valid decimal value.", fieldName), "sourceText", Nothing)
+                Dim exc As New ArgumentException(String.Format("Invalid Boolean: {1} could not be converted to a valid decimal value.", fieldName, sourceValue), "sourceText", Nothing)
                 logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Invalid Boolean", exc, String.Empty, sourceValue, EventType.Invalid_Boolean))
             End If
         End If
@@ -353,7 +353,7 @@ Partial Public Module GlobalMethods
                     retVal = retVal.Substring(0, fieldLimit)
                     ConversionLogWriter.logErrorMessages(fieldName, EventType.Truncation.ToString.Replace("_", " "), "Value Too Long", fieldName & " is longer than " & fieldLimit & " characters, truncating it to " & fieldLimit & " characters", value, retVal, logs, logTemplate)
                 Catch ex As Exception
-                    Dim exc As New ArgumentException(String.Format("Value Too Long" & value & " error trying to truncate value.", fieldName), "sourceText", ex)
+                    Dim exc As New ArgumentException(String.Format("Value Too Long{1} error trying to truncate value.", fieldName, value), "sourceText", ex)
                     logs.Add(ConversionLogWriter.CreateLogEntry(logTemplate, "Value Too Long", exc, String.Empty, value, EventType.Truncation))
                 End Try
             End If

@@ -623,14 +623,16 @@ Partial Public Class frmMain
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sdestinationDatabaseName), "[server]", sdestinationDatabaseServer)
 
         dbConn.Open()
-        ' The wait cursor is set only after Open succeeds, so the time spent connecting shows the
-        ' normal cursor.
-        Me.Cursor = Cursors.WaitCursor
-        GlobalMethods.DoDocCountsReport(dbConn, localLogFolder)
-
-        Me.Cursor = Cursors.Default
-        dbConn.Close()
-        dbConn.Dispose()
+        Try
+            ' The wait cursor is set only after Open succeeds, so the time spent connecting shows the
+            ' normal cursor.
+            Me.Cursor = Cursors.WaitCursor
+            GlobalMethods.DoDocCountsReport(dbConn, localLogFolder)
+        Finally
+            Me.Cursor = Cursors.Default
+            dbConn.Close()
+            dbConn.Dispose()
+        End Try
 
     End Sub
 
@@ -651,12 +653,14 @@ Partial Public Class frmMain
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sdestinationDatabaseName), "[server]", sdestinationDatabaseServer)
 
         dbConn.Open()
-        Me.Cursor = Cursors.WaitCursor
-        GlobalMethods.DoMarriageLicenseBalanceReport(dbConn, localLogFolder)
-
-        Me.Cursor = Cursors.Default
-        dbConn.Close()
-        dbConn.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            GlobalMethods.DoMarriageLicenseBalanceReport(dbConn, localLogFolder)
+        Finally
+            Me.Cursor = Cursors.Default
+            dbConn.Close()
+            dbConn.Dispose()
+        End Try
     End Sub
 
     Public Sub CreateTitlesReport()
@@ -676,12 +680,14 @@ Partial Public Class frmMain
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sDestinationDatabaseName), "[server]", sDestinationDatabaseServer)
 
         dbConn.Open()
-        Me.Cursor = Cursors.WaitCursor
-        GlobalMethods.DoTitlesBalancingReport(dbConn, localLogFolder)
-
-        Me.Cursor = Cursors.Default
-        dbConn.Close()
-        dbConn.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            GlobalMethods.DoTitlesBalancingReport(dbConn, localLogFolder)
+        Finally
+            Me.Cursor = Cursors.Default
+            dbConn.Close()
+            dbConn.Dispose()
+        End Try
     End Sub
     Public Sub CreateConversionReport()
         Dim sDestinationDatabaseServer As String
@@ -700,13 +706,15 @@ Partial Public Class frmMain
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sDestinationDatabaseName), "[server]", sDestinationDatabaseServer)
 
         dbConn.Open()
-        Me.Cursor = Cursors.WaitCursor
-        Dim status As New Status(0)
-        GlobalMethods.DoConversionReport(dbConn, localLogFolder, status)
-
-        Me.Cursor = Cursors.Default
-        dbConn.Close()
-        dbConn.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            Dim status As New Status(0)
+            GlobalMethods.DoConversionReport(dbConn, localLogFolder, status)
+        Finally
+            Me.Cursor = Cursors.Default
+            dbConn.Close()
+            dbConn.Dispose()
+        End Try
     End Sub
 
     Public Sub FindDocsWithoutImages()
@@ -723,16 +731,18 @@ Partial Public Class frmMain
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sDestinationDatabaseName), "[server]", sDestinationDatabaseServer)
 
         dbConn.Open()
-        ' DataController.CreateConnectionString receives the same server and database values used
-        ' to build dbConn.
-        ConversionStorage.DataController.CreateConnectionString(sDestinationDatabaseServer, sDestinationDatabaseName)
-        Me.Cursor = Cursors.WaitCursor
-        Dim status As New Status(0)
-        GlobalMethods.FindDocumentsWithoutImages(dbConn, status)
-
-        Me.Cursor = Cursors.Default
-        dbConn.Close()
-        dbConn.Dispose()
+        Try
+            ' DataController.CreateConnectionString receives the same server and database values used
+            ' to build dbConn.
+            ConversionStorage.DataController.CreateConnectionString(sDestinationDatabaseServer, sDestinationDatabaseName)
+            Me.Cursor = Cursors.WaitCursor
+            Dim status As New Status(0)
+            GlobalMethods.FindDocumentsWithoutImages(dbConn, status)
+        Finally
+            Me.Cursor = Cursors.Default
+            dbConn.Close()
+            dbConn.Dispose()
+        End Try
 
     End Sub
 
@@ -856,5 +866,7 @@ Partial Public Class frmMain
         ' GlobalMethods.SharedConnection to the dialog through con.
         lg.con = GlobalMethods.SharedConnection
         lg.ShowDialog()
+        ' A form shown modally is hidden, not disposed, when it closes.
+        lg.Dispose()
     End Sub
 End Class

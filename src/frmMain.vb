@@ -124,138 +124,142 @@ Partial Public Class frmMain
         Me.Cursor = Cursors.WaitCursor
         Me.SetFormState(False)
 
-        If Not logPath.EndsWith("\") Then logPath &= "\"
+        Try
+            If Not logPath.EndsWith("\") Then logPath &= "\"
 
-        ' FileMode.Create replaces any ConversionLog.txt already in the folder. Only the
-        ' ConversionLog table keeps entries from earlier runs.
-        mLogFileFileStream = New IO.FileStream(logPath & "ConversionLog.txt", IO.FileMode.Create)
-        mLogFileStreemWriter = New IO.StreamWriter(mLogFileFileStream)
+            ' FileMode.Create replaces any ConversionLog.txt already in the folder. Only the
+            ' ConversionLog table keeps entries from earlier runs.
+            mLogFileFileStream = New IO.FileStream(logPath & "ConversionLog.txt", IO.FileMode.Create)
+            mLogFileStreemWriter = New IO.StreamWriter(mLogFileFileStream)
 
-        ' Run-level events pass DocID 0 and empty value fields. The event name has underscores
-        ' turned into spaces, so Start_Conversion is logged as "Start Conversion".
-        GlobalMethods.WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "Begin conversion", ConversionSections.Conversion.ToString(), EventType.Start_Conversion.ToString().Replace("_", " "))
-        Me.WriteLogEntry("Begin conversion [" & Now.ToShortDateString() & " " & Now.ToLongTimeString() & "]")
+            ' Run-level events pass DocID 0 and empty value fields. The event name has underscores
+            ' turned into spaces, so Start_Conversion is logged as "Start Conversion".
+            GlobalMethods.WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "Begin conversion", ConversionSections.Conversion.ToString(), EventType.Start_Conversion.ToString().Replace("_", " "))
+            Me.WriteLogEntry("Begin conversion [" & Now.ToShortDateString() & " " & Now.ToLongTimeString() & "]")
 
-        ' This is typed as Object so the same converter methods can receive either the OLE DB or
-        ' the ODBC connection.
-        Dim srcDbConn As Object
+            ' This is typed as Object so the same converter methods can receive either the OLE DB or
+            ' the ODBC connection.
+            Dim srcDbConn As Object
 
-        If Me.radDb.Checked = True Then
-            srcDbConn = oleConn
-            ' The OLE DB string is filled with the source server and source database from
-            ' txtSrcServer and txtSrcData, not the destination ones.
-            destConnString = Replace(Replace(destConnString, "[database]", srcData), "[server]", srcServer)
-            oleConn.ConnectionString = destConnString
-            oleConn.Open()
-        Else
-            srcDbConn = odbcConn
-            odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & srcDataFilePath
-            odbcConn.Open()
-        End If
+            If Me.radDb.Checked = True Then
+                srcDbConn = oleConn
+                ' The OLE DB string is filled with the source server and source database from
+                ' txtSrcServer and txtSrcData, not the destination ones.
+                destConnString = Replace(Replace(destConnString, "[database]", srcData), "[server]", srcServer)
+                oleConn.ConnectionString = destConnString
+                oleConn.Open()
+            Else
+                srcDbConn = odbcConn
+                odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & srcDataFilePath
+                odbcConn.Open()
+            End If
 
-        ' Sections run in this fixed order whatever boxes are checked. Each one is bracketed by a
-        ' start row and an end row in the ConversionLog table.
-        If Me.chkInst.Checked = True Then
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Instruments", ConversionSections.Instruments.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting instruments...")
-            ConvertInstruments(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Instruments", ConversionSections.Instruments.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting instruments...")
-        End If
-
-
-        If Me.chkSubdiv.Checked = True Then
-            ' Subdivisions and customers are both logged under the Lookups section.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Subdivisions", ConversionSections.Lookups.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting subdivisions...")
-            ConvertSubdivisions(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Subdivisions", ConversionSections.Lookups.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting subdivisions...")
-        End If
-
-        If Me.chkCust.Checked = True Then
-            'Convert customers here.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Customers", ConversionSections.Lookups.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            ConvertCustomers(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Customers", ConversionSections.Lookups.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
-
-        If Me.chkDocs.Checked = True Then
-            'Convert Documents here.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Documents", ConversionSections.Documents.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting documents...")
-            ConvertDocuments(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Documents", ConversionSections.Documents.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
-
-        If Me.chkNames.Checked = True Then
-            'Convert parties here.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Parties", ConversionSections.Parties.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting parties...")
-            ConvertParties(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Parties", ConversionSections.Parties.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
-
-        If Me.chkLegal.Checked = True Then
-            'Convert legals here.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Legals", ConversionSections.Legals.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting legals...")
-            ConvertLegals(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Legals", ConversionSections.Legals.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
-
-        If Me.chkPartyAddress.Checked = True Then
-        End If
-
-        If Me.chkRelated.Checked = True Then
-            'Convert related docs here.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Related Docs", ConversionSections.Related.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting related docs...")
-            ConvertRelatedDocs(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Related Docs", ConversionSections.Related.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
-
-        If Me.chkParcel.Checked = True Then
-        End If
+            ' Sections run in this fixed order whatever boxes are checked. Each one is bracketed by a
+            ' start row and an end row in the ConversionLog table.
+            If Me.chkInst.Checked = True Then
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Instruments", ConversionSections.Instruments.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting instruments...")
+                ConvertInstruments(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Instruments", ConversionSections.Instruments.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting instruments...")
+            End If
 
 
-        If Me.chkImages.Checked = True Then
-            'Update the document image locations.
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Images", ConversionSections.Images.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
-            WriteLogEntry("Converting images...")
-            ConvertImages(srcDbConn, sqlConn)
-            GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Images", ConversionSections.Images.ToString(), EventType.End_Section.ToString().Replace("_", " "))
-        End If
+            If Me.chkSubdiv.Checked = True Then
+                ' Subdivisions and customers are both logged under the Lookups section.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Subdivisions", ConversionSections.Lookups.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting subdivisions...")
+                ConvertSubdivisions(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Subdivisions", ConversionSections.Lookups.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting subdivisions...")
+            End If
 
-        GlobalMethods.WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "End conversion", ConversionSections.Conversion.ToString, EventType.End_Conversion.ToString().Replace("_", " "))
-        ' The two trailing newlines leave a blank gap after each run's entries in the text file.
-        Me.WriteLogEntry("End conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" & Environment.NewLine & Environment.NewLine)
+            If Me.chkCust.Checked = True Then
+                'Convert customers here.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Customers", ConversionSections.Lookups.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                ConvertCustomers(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Customers", ConversionSections.Lookups.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
 
-        ' Flush before Close makes sure buffered lines reach the file. Closing the StreamWriter
-        ' also closes the FileStream under it.
-        mLogFileStreemWriter.Flush()
-        mLogFileStreemWriter.Close()
+            If Me.chkDocs.Checked = True Then
+                'Convert Documents here.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Documents", ConversionSections.Documents.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting documents...")
+                ConvertDocuments(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Documents", ConversionSections.Documents.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
 
+            If Me.chkNames.Checked = True Then
+                'Convert parties here.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Parties", ConversionSections.Parties.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting parties...")
+                ConvertParties(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Parties", ConversionSections.Parties.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
+
+            If Me.chkLegal.Checked = True Then
+                'Convert legals here.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Legals", ConversionSections.Legals.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting legals...")
+                ConvertLegals(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Legals", ConversionSections.Legals.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
+
+            If Me.chkPartyAddress.Checked = True Then
+            End If
+
+            If Me.chkRelated.Checked = True Then
+                'Convert related docs here.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Related Docs", ConversionSections.Related.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting related docs...")
+                ConvertRelatedDocs(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Related Docs", ConversionSections.Related.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
+
+            If Me.chkParcel.Checked = True Then
+            End If
+
+
+            If Me.chkImages.Checked = True Then
+                'Update the document image locations.
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Converting Images", ConversionSections.Images.ToString(), EventType.Start_Section.ToString().Replace("_", " "))
+                WriteLogEntry("Converting images...")
+                ConvertImages(srcDbConn, sqlConn)
+                GlobalMethods.WriteConversionLog(0, "", "", "", "", "", "Finished Images", ConversionSections.Images.ToString(), EventType.End_Section.ToString().Replace("_", " "))
+            End If
+
+            GlobalMethods.WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "End conversion", ConversionSections.Conversion.ToString, EventType.End_Conversion.ToString().Replace("_", " "))
+            ' The two trailing newlines leave a blank gap after each run's entries in the text file.
+            Me.WriteLogEntry("End conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" & Environment.NewLine & Environment.NewLine)
+        Finally
+            ' This part runs whether the run ends or a section throws, so the text log, the form
+            ' and the connections are never left held. Close flushes the buffered lines first, and
+            ' closing the StreamWriter also closes the FileStream under it; a writer that is
+            ' Nothing, or already closed because this run's log file could not be made, is left.
+            If Not IsNothing(mLogFileStreemWriter) Then mLogFileStreemWriter.Close()
+
+            Me.Cursor = Cursors.Default
+            Me.SetFormState(True)
+
+            ' Both source connections were created with New, so neither is Nothing here. Closing a
+            ' connection that was never opened does nothing.
+            If Not IsNothing(oleConn) Then
+                oleConn.Close()
+                oleConn.Dispose()
+            End If
+
+            If Not IsNothing(odbcConn) Then
+                odbcConn.Close()
+                odbcConn.Dispose()
+            End If
+
+            sqlConn.Close()
+            sqlConn.Dispose()
+        End Try
+
+        ' Reached only when every section finished; a section's exception has left Convert above.
         Dim s As Status = New Status(0)
         s.UpdateMessage("Conversion complete!", True)
-
-        Me.Cursor = Cursors.Default
-        Me.SetFormState(True)
-
-        ' Both source connections were created with New, so neither is Nothing here. Closing a
-        ' connection that was never opened does nothing.
-        If Not IsNothing(oleConn) Then
-            oleConn.Close()
-            oleConn.Dispose()
-        End If
-
-        If Not IsNothing(odbcConn) Then
-            odbcConn.Close()
-            odbcConn.Dispose()
-        End If
-
-        sqlConn.Close()
-        sqlConn.Dispose()
 
     End Sub
 

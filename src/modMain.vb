@@ -954,8 +954,8 @@ Module modMain
         ' DataTable only to size its Status, then executes the same command again as a reader.
         Dim objSrcDataTable As New DataTable
         Dim objDestCmd As New SqlCommand
-        Dim objDr As OleDbDataReader
-        Dim objDrs As OleDbDataReader
+        Dim objDr
+        Dim objDrs
         Dim sSrcSQL As String = String.Empty
         Dim objSrcCmd
         Dim adpSrc
@@ -965,8 +965,14 @@ Module modMain
 
         sSQL = subdivisionsTable
 
-        objSrcCmd = New OleDbCommand
-        adpSrc = New OleDbDataAdapter
+        ' The provider follows the source-type radio, as for instruments.
+        If frmMain.radDb.Checked Then
+            objSrcCmd = New OleDbCommand
+            adpSrc = New OleDbDataAdapter
+        Else
+            objSrcCmd = New OdbcCommand
+            adpSrc = New OdbcDataAdapter
+        End If
 
         objSrcCmd.Connection = conSrc
         objDestCmd.Connection = sqlDestConnection
@@ -993,12 +999,18 @@ Module modMain
             objStatus.incrementCount()
             ProcessCities(objDr, sqlDestConnection, objStatus)
         Loop
+        objDr.Close()
 
 
         ' A new command and adapter are built for the subdivision pass instead of reusing the city
         ' query's command.
-        objSrcCmd = New OleDbCommand
-        adpSrc = New OleDbDataAdapter
+        If frmMain.radDb.Checked Then
+            objSrcCmd = New OleDbCommand
+            adpSrc = New OleDbDataAdapter
+        Else
+            objSrcCmd = New OdbcCommand
+            adpSrc = New OdbcDataAdapter
+        End If
 
         objSrcCmd.Connection = conSrc
         objDestCmd.Connection = sqlDestConnection
@@ -1020,6 +1032,7 @@ Module modMain
             objStatus.incrementCount()
             ProcessSubdivisions(objDrs, sqlDestConnection, objStatus)
         Loop
+        objDrs.Close()
 
 
         objDestCmd.Dispose()
@@ -1191,6 +1204,7 @@ Module modMain
 
         End If
 
+        drSrc.Close()
         objSrcCmd.Dispose()
         objDestCmd.Dispose()
 
@@ -1511,14 +1525,14 @@ Module modMain
             Dim IsInvalidField As Boolean = False
 
             ' A month/day of "0000" is replaced from the document date, or failing that the return
-            ' date, by taking the characters after the fourth of the yyyyMMdd string, so
-            ' "19980315" gives "0315". A source date starting "0000" or "9999" is skipped, and
-            ' when both are skipped "0101" is used.
+            ' date, by taking the last four characters of the yyyyMMdd or yyMMdd string, so
+            ' "19980315" and "980315" give "0315". A source date of another length, or starting
+            ' "0000" or "9999", is skipped, and when both are skipped "0101" is used.
             If sRecMMDD = "0000" Then
-                If Not sDocDate.StartsWith("0000") And Not sDocDate.StartsWith("9999") Then
-                    sRecMMDD = sDocDate.Substring(4)
-                ElseIf Not sReturnDate.StartsWith("0000") And Not sReturnDate.StartsWith("9999") Then
-                    sRecMMDD = sReturnDate.Substring(4)
+                If (sDocDate.Length = 8 Or sDocDate.Length = 6) And Not sDocDate.StartsWith("0000") And Not sDocDate.StartsWith("9999") Then
+                    sRecMMDD = sDocDate.Substring(sDocDate.Length - 4)
+                ElseIf (sReturnDate.Length = 8 Or sReturnDate.Length = 6) And Not sReturnDate.StartsWith("0000") And Not sReturnDate.StartsWith("9999") Then
+                    sRecMMDD = sReturnDate.Substring(sReturnDate.Length - 4)
                 Else
                     sRecMMDD = "0101"
                 End If
@@ -1526,12 +1540,13 @@ Module modMain
                 IsInvalidField = True
             Else
                 ' A zero month alone ("0015") becomes "0115", and a zero day alone ("0300")
-                ' becomes "0301". Each repair flags the row.
+                ' becomes "0301". Each repair flags the row. A blank month/day is left to fail the
+                ' parse below and take the default date.
                 If sRecMMDD.StartsWith("00") Then
                     sRecMMDD = "01" & sRecMMDD.Substring(2)
 
                     IsInvalidField = True
-                ElseIf sRecMMDD.Substring(2) = "00" Then
+                ElseIf sRecMMDD.Length >= 2 AndAlso sRecMMDD.Substring(2) = "00" Then
                     sRecMMDD = sRecMMDD.Substring(0, 2) & "01"
 
                     IsInvalidField = True
@@ -1539,12 +1554,13 @@ Module modMain
             End If
 
             ' A zero year takes the first four characters of the document date, or failing that
-            ' the return date, otherwise "1800". For example, "19980315" gives "1998".
+            ' the return date, otherwise "1800", with a six-digit date read as 19yyMMdd as below.
+            ' For example, "19980315" and "980315" give "1998".
             If sRecYYYY = "0000" Then
-                If Not sDocDate.StartsWith("0000") And Not sDocDate.StartsWith("9999") Then
-                    sRecYYYY = sDocDate.Substring(0, 4)
-                ElseIf Not sReturnDate.StartsWith("0000") And Not sReturnDate.StartsWith("9999") Then
-                    sRecYYYY = sReturnDate.Substring(0, 4)
+                If (sDocDate.Length = 8 Or sDocDate.Length = 6) And Not sDocDate.StartsWith("0000") And Not sDocDate.StartsWith("9999") Then
+                    sRecYYYY = If(sDocDate.Length = 6, "19" & sDocDate, sDocDate).Substring(0, 4)
+                ElseIf (sReturnDate.Length = 8 Or sReturnDate.Length = 6) And Not sReturnDate.StartsWith("0000") And Not sReturnDate.StartsWith("9999") Then
+                    sRecYYYY = If(sReturnDate.Length = 6, "19" & sReturnDate, sReturnDate).Substring(0, 4)
                 Else
                     sRecYYYY = "1800"
                 End If
@@ -2241,6 +2257,11 @@ Module modMain
 
             ConversionStorage.DataController.legals.StoreLegal(vo)
 
+            If logs.Any Then
+                'Store logs
+                ConversionLogProvider.StoreConversionLogs(logs)
+            End If
+
         Catch ex As Exception
             ConversionLogWriter.LogException(iDocID, sDocLinkKey, GlobalMethods.ConversionSections.Legals, "Exception occurred while writing legal record", ex, GlobalMethods.EventType.Exception)
         End Try
@@ -2681,12 +2702,13 @@ Module modMain
                 Dim frameCount As Integer
 
                 ' The image is read through a stream over the file's bytes, so no file stays open and
-                ' GDI+ gets no backslash path. The split branch disposes the bitmap before deleting
-                ' the original.
+                ' GDI+ gets no backslash path. The bitmap serves only to count the frames and is
+                ' disposed at once, whichever branch follows.
                 bmpImage = Bitmap.FromStream(New MemoryStream(System.IO.File.ReadAllBytes(sImagePath & sImageFile)))
                 ' The frame count along the page dimension separates single-page from multi-page
                 ' TIFFs.
                 frameCount = bmpImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
+                bmpImage.Dispose()
 
                 If frameCount > 1 Then
 
@@ -2718,7 +2740,6 @@ Module modMain
                             SetAndMoveImages(validatedImageSplit, sImagePath, destPath & docRelativePath, sqlDestConnection, copyMoveType)
                         End If
                     Next
-                    bmpImage.Dispose()
 
                     ' In Move mode the original multi-page file is deleted once every page has
                     ' been handled, whether or not each page's copy succeeded.
@@ -2735,7 +2756,7 @@ Module modMain
             End If
 
         Catch ex As Exception
-
+            ConversionLogWriter.LogException(iDocID, sImageDocument, GlobalMethods.ConversionSections.Images, "Exception occurred while processing image", ex, GlobalMethods.EventType.Exception)
         End Try
 
 

@@ -59,19 +59,22 @@ End Class
 
 Public Class TextSourceTests
     <Fact>
-    Public Sub ConvertsInstrumentsAndDocumentsFromTextFiles()
+    Public Sub ConvertsInstrumentsSubdivisionsAndDocumentsFromTextFiles()
         Dim ws As New Workspace
         ws.SourceText("InstTable.txt",
             "CODE,FEENUM,MMDD,YEAR,RECTIME,RECAMPM,BOOK,PAGE,INSTDATE,PAGECNT,PAYMENT,INSTAMOUNT,RETNAME1,RETNAME2,RETNAME3,RETNAME4,RETZIP5,RETZIP4,RETDATE,Id",
             "DEED,2001-15,0315,2001,0930,AM,12,34,20010314,2,1500,0,JOHN SMITH,1 MAIN ST,,SPRINGFIELD SD,57001,,20010320,1",
             "MORT,2001-16,0316,2001,0200,,12,35,20010315,1,,,,,,,,,,2")
+        ws.SourceText("IndexTable.txt", "COMPONENT1,COMPONENT2,Type,SubType", "AUROR,P7,T,P", "BROOK,P9,T,P")
         Workspace.MainWindow.radSrc.Checked = True
         Workspace.MainWindow.chkInst.Checked = True
+        Workspace.MainWindow.chkSubdiv.Checked = True
         Workspace.MainWindow.chkDocs.Checked = True
 
         Workspace.AnsweringMessageBoxes(Sub() Workspace.MainWindow.Convert())
 
         Assert.Equal(5L, ws.Scalar("SELECT COUNT(*) FROM Instruments"))
+        Assert.Equal("AUROR-P7;BROOK-P9", String.Join(";", ws.Rows("SELECT SubdivisionName FROM Subdivisions ORDER BY SubdivisionName").Rows.Cast(Of DataRow).Select(Function(r) r(0))))
         Assert.Equal("2001-15|2001-03-15 09:30:00|15|DEED;2001-16|2001-03-16 14:00:00|0|MORT",
                      String.Join(";", ws.Rows("SELECT d.DocNumber, d.RecordDateTime, d.Paid, i.InstrumentCode FROM Documents d JOIN DocumentInstruments di ON di.DocID = d.DocID " &
                                               "JOIN Instruments i ON i.InstrumentID = di.InstrumentID ORDER BY d.DocID").Rows.Cast(Of DataRow).

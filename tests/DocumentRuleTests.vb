@@ -104,7 +104,10 @@ Public Class DocumentRuleTests
             "BOGUS," & longNumber & ",0315,2001,0930,AM,BOOK-ABCDEFGHIJKLMNOPQRSTUVWXYZ,PAGE-ABCDEFG,19981345,abc,,,JOHN SMITH,1 MAIN " & Chr(7) & "ST,,SPRINGFIELD SD,57001,,20010320,1",
             ",2001-16,1345,2001,,,,,1998031,,,,,,,,,,20010320,2",
             ",2001-17,0000,0000,,,,,20010314,,,,,,,,,,20010320,3",
-            ",2001-18,0000,0000,,,,,00000000,,,,,,,,,,99999999,4")
+            ",2001-18,0000,0000,,,,,00000000,,,,,,,,,,99999999,4",
+            ",2001-19,0000,0000,,,,,980314,,,,,,,,,,20010320,5",
+            ",2001-20,0000,0000,,,,,,,,,,,,,,,20010320,6",
+            ",2001-21,,2001,,,,,20010314,,,,,,,,,,20010320,7")
         ws.SourceText("Names.txt", "Id,PT,NAME", "1,1,SMITH JOHN", "1,1,", "1,2,JONES ANN")
         modMain.grantorsTable = "Names"
         modMain.granteesTable = "Names"
@@ -117,9 +120,11 @@ Public Class DocumentRuleTests
         Convert(Workspace.MainWindow.chkDocs, Workspace.MainWindow.chkNames)
 
         ' Month 13 can't be parsed: the default date. A 0000 month/day and year come from the document
-        ' date, or are 0101 and 1800 when it (and the return date) is 0000... or 9999....
+        ' date (a six-digit one read as 19yyMMdd), else the return date, or are 0101 and 1800 when both
+        ' are 0000... or 9999.... A blank month/day gives the default date.
         Assert.Equal("2001-123456789012345|2001-03-15 09:30||1 MAIN ST|SPRINGFIELD|0;2001-16|1800-01-01 08:00||||0;" &
-                     "2001-17|2001-03-14 08:00|2001-03-14 00:00|||0;2001-18|1800-01-01 08:00||||0",
+                     "2001-17|2001-03-14 08:00|2001-03-14 00:00|||0;2001-18|1800-01-01 08:00||||0;2001-19|1998-03-14 08:00|1998-03-14 00:00|||0;" &
+                     "2001-20|2001-03-20 08:00||||0;2001-21|1800-01-01 08:00|2001-03-14 00:00|||0",
                      Text(ws, "SELECT d.DocNumber, d.RecordDateTime, d.DocumentDate, d.ReturnAdd1, d.ReturnCity, di.InstrumentID FROM Documents d JOIN DocumentInstruments di ON di.DocID = d.DocID ORDER BY d.DocID"))
         Assert.Equal("BOOK-ABCDEFGHIJKLMNOPQRSTUVWXY|PAGE-ABCDE|", Text(ws, "SELECT Book, Page, Pages FROM DocumentInstruments di JOIN Documents d ON d.DocID = di.DocID WHERE di.DocID = 1"))
         Assert.Equal(String.Join(";", {
@@ -135,9 +140,13 @@ Public Class DocumentRuleTests
         Assert.Equal({"2001-16|Invalid Rec Date: Invalid Rec Date using default date|RecDate: 13452001|1/1/1800 0800 AM",
                       "2001-16|Invalid Doc Date: Invalid Doc Date using new value|DocDate: 1998031|",
                       "2001-17|Invalid Rec Date: Invalid Rec Date using new value|RecDate: 00000000|03142001 0800 AM",
-                      "2001-18|Invalid Rec Date: Invalid Rec Date using new value|RecDate: 00000000|01011800 0800 AM"}, others)
+                      "2001-18|Invalid Rec Date: Invalid Rec Date using new value|RecDate: 00000000|01011800 0800 AM",
+                      "2001-19|Invalid Rec Date: Invalid Rec Date using new value|RecDate: 00000000|03141998 0800 AM",
+                      "2001-20|Invalid Rec Date: Invalid Rec Date using new value|RecDate: 00000000|03202001 0800 AM",
+                      "2001-20|Invalid Doc Date: Invalid Doc Date using new value|DocDate: |",
+                      "2001-21|Invalid Rec Date: Invalid Rec Date using default date|RecDate: 2001|1/1/1800 0800 AM"}, others)
         Assert.Equal(0L, ws.Scalar("SELECT COUNT(*) FROM ConversionLog WHERE ConversionSection = 'Documents' AND Type NOT LIKE '%Section' " &
-                                   "AND DocNumber NOT IN ('" & longNumber & "', '2001-16', '2001-17', '2001-18')"))
+                                   "AND DocNumber NOT IN ('" & longNumber & "', '2001-16', '2001-17', '2001-18', '2001-19', '2001-20', '2001-21')"))
 
         ' The party row without a name is left out.
         Assert.Equal("SMITH JOHN|1|1;JONES ANN|2|1", Text(ws, "SELECT PartyName, PartyType, SortOrder FROM Parties WHERE DocID = 1 ORDER BY PartyID"))

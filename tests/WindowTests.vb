@@ -118,6 +118,11 @@ Public Class WindowTests
                             End Sub)
             Assert.Equal(logged, listed)
         Next
+        ' The source server now names a folder without the source, so the instruments section fails:
+        ' the run stops with its error, yet closes the text log and gives the form back.
+        Assert.ThrowsAny(Of Exception)(Sub() Workspace.MainWindow.btnConvert.PerformClick())
+        Assert.True(Workspace.MainWindow.btnConvert.Enabled)
+        Assert.StartsWith("Begin conversion", My.Computer.FileSystem.ReadAllText(IO.Path.Combine(ws.Root, "logs", "ConversionLog.txt")))
     End Sub
 
     <Fact>
