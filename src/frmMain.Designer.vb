@@ -1,7 +1,8 @@
 ''' <summary>
-''' The main window itself: the controls that frmMain.vb and frmMain.2.vb do not declare, the
-''' layout, the wiring of the handlers (the other parts have no Handles clauses) and the members
-''' the conversion code calls (SetFormState, WriteLogEntry, SaveSettings and the log file fields).
+''' The main window itself: the controls that frmMain.vb and frmMain.MappingsAndMenus.vb do not
+''' declare, the layout, the wiring of the handlers (the other parts have no Handles clauses) and
+''' the members the conversion code calls (SetFormState, WriteLogEntry, SaveSettings and the log
+''' file fields).
 ''' </summary>
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
