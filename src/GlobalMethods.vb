@@ -92,16 +92,16 @@ Partial Public Module GlobalMethods
         ' as well.
         Dim reader As SqlClient.SqlDataReader = cmd1.ExecuteReader
 
-        Dim foo = MessageBox.Show(String.Format("There are {0} documents without images, now creating an error message for each one.", docCount), "Find Documents Without Images", MessageBoxButtons.OKCancel)
+        Dim answer = MessageBox.Show(String.Format("There are {0} documents without images, now creating an error message for each one.", docCount), "Find Documents Without Images", MessageBoxButtons.OKCancel)
 
         ' Closing the message box with its close button also returns Cancel, so only an explicit
         ' OK starts writing entries.
-        If foo = Windows.Forms.DialogResult.Cancel Then
+        If answer = Windows.Forms.DialogResult.Cancel Then
             MessageBox.Show("Cancel pressed, no errors have been created.")
             reader.Close()
             cmd1.Dispose()
             Exit Sub
-        ElseIf foo = Windows.Forms.DialogResult.OK Then
+        ElseIf answer = Windows.Forms.DialogResult.OK Then
             While reader.Read
                 ' The SqlDataReader overload of GetDataField returns trimmed text, so DocID comes
                 ' back as a string and is converted to Integer for the log entry.

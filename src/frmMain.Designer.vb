@@ -435,7 +435,7 @@ Partial Public Class frmMain
         AddHandler Me.Load, AddressOf Me.frmMain_Load
         AddHandler Me.txtDestDatabase.Leave, AddressOf Me.txtDestDatabase_Leave
         AddHandler Me.btnImageBrowse.Click, AddressOf Me.btnImageBrowse_Click
-        AddHandler Me.radDb.CheckedChanged, AddressOf Me.RadioButton1_CheckedChanged
+        AddHandler Me.radDb.CheckedChanged, AddressOf Me.radDb_CheckedChanged
         AddHandler Me.radSrc.CheckedChanged, AddressOf Me.radSrc_CheckedChanged
         AddHandler Me.btnTest.Click, AddressOf Me.btnTest_Click
         AddHandler Me.btnConvert.Click, AddressOf Me.btnConvert_Click

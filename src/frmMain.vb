@@ -58,7 +58,7 @@ Partial Public Class frmMain
         ' set again just before Open in the text-file branch.
         odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & srcDataFilePath
         Dim oleConn As New OleDb.OleDbConnection
-        Dim destConnString As String = "Provider=SQLOLEDB.1;Persist Security Info=False;Integrated Security=SSPI;Initial Catalog=[database];Data Source=[server];"
+        Dim srcConnString As String = "Provider=SQLOLEDB.1;Persist Security Info=False;Integrated Security=SSPI;Initial Catalog=[database];Data Source=[server];"
 
         ' Each table is created only when HasConversionTable reports it missing. A rerun therefore
         ' keeps the rows already in existing tables.
@@ -145,8 +145,8 @@ Partial Public Class frmMain
                 srcDbConn = oleConn
                 ' The OLE DB string is filled with the source server and source database from
                 ' txtSrcServer and txtSrcData, not the destination ones.
-                destConnString = Replace(Replace(destConnString, "[database]", srcData), "[server]", srcServer)
-                oleConn.ConnectionString = destConnString
+                srcConnString = Replace(Replace(srcConnString, "[database]", srcData), "[server]", srcServer)
+                oleConn.ConnectionString = srcConnString
                 oleConn.Open()
             Else
                 srcDbConn = odbcConn

@@ -910,17 +910,15 @@ Module modMain
     ''' </summary>
     Private Sub ProcessInstruments(ByVal dataReader As Object, ByVal sqlDestConnection As SqlConnection, ByVal status As Status)
         Dim code As String
-        Dim customerName As String
+        Dim instrumentName As String
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
 
         Dim validator As New InstrumentsValidator
 
-        ' Despite its name, customerName holds the instrument name read through
-        ' instrumentNameField.
-        customerName = GlobalMethods.GetDataField(dataReader, instrumentNameField)
-        validator.setInstrumentName(customerName, logs)
+        instrumentName = GlobalMethods.GetDataField(dataReader, instrumentNameField)
+        validator.setInstrumentName(instrumentName, logs)
         code = GlobalMethods.GetDataField(dataReader, instrumentCodeField)
-        validator.setCode(code, customerName, logs)
+        validator.setCode(code, instrumentName, logs)
 
         Dim vo = validator.Validate
 
@@ -984,11 +982,11 @@ Module modMain
         objSrcCmd.CommandText = sSrcSQL
         adpSrc.SelectCommand = objSrcCmd
 
-        Dim objSrcDataTable3 As New DataTable
+        Dim objCitiesDataTable As New DataTable
         Dim aRecCount As Integer
 
-        adpSrc.Fill(objSrcDataTable3)
-        aRecCount = objSrcDataTable3.Rows.Count
+        adpSrc.Fill(objCitiesDataTable)
+        aRecCount = objCitiesDataTable.Rows.Count
 
         ' The Status counts toward the number of distinct names, and each reader row increments it
         ' once before processing.
@@ -1111,16 +1109,16 @@ Module modMain
     Public Sub ProcessCities(ByVal dr As Object, ByVal sqlDestConnection As SqlClient.SqlConnection, ByVal status As Status)
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
 
-        Dim code As String = GlobalMethods.GetDataField(dr, cityNameField)
+        Dim cityName As String = GlobalMethods.GetDataField(dr, cityNameField)
 
         ' Names longer than 50 characters are cut down, so a 60-character name keeps its first 50,
         ' and no log entry records the cut.
-        If code.Length > 50 Then
-            code = code.Substring(0, 50)
+        If cityName.Length > 50 Then
+            cityName = cityName.Substring(0, 50)
         End If
 
         Dim city = New Domain.City
-        city.CityName = code
+        city.CityName = cityName
 
         InsertCity(city)
 
@@ -1415,16 +1413,16 @@ Module modMain
         odbcDataAdapter.Fill(objSrcDataTable)
 
         Dim dr As OdbcDataReader = odbcSrcCommand.ExecuteReader
-        Dim vals As String = String.Empty
+        Dim newCode As String = String.Empty
         Dim oldCode As String = String.Empty
         mapCodeNum = 0
         While dr.Read
             mapCodeNum += 1
             oldCode = ""
-            vals = ""
+            newCode = ""
             oldCode = CType(dr.Item("OldCode"), String)
-            vals = CType(dr.Item("NewCode"), String)
-            dict.Add(oldCode, vals)
+            newCode = CType(dr.Item("NewCode"), String)
+            dict.Add(oldCode, newCode)
         End While
         dr.Close()
         Return dict
@@ -1982,11 +1980,11 @@ Module modMain
         objSrcCmd.CommandText = sSrcSQL
         adpSrc.SelectCommand = objSrcCmd
 
-        Dim objSrcDataTable4 As New DataTable
+        Dim objGrantorsDataTable As New DataTable
         ' This fill only counts rows for the Status; the rows themselves come from the reader
         ' below.
-        adpSrc.Fill(objSrcDataTable4)
-        rowCount = objSrcDataTable4.Rows.Count
+        adpSrc.Fill(objGrantorsDataTable)
+        rowCount = objGrantorsDataTable.Rows.Count
         Dim objStatus As New Status(rowCount)
 
         If frmMain.radDb.Checked Then
@@ -2350,10 +2348,10 @@ Module modMain
 
         Dim relatedDocValidator As New RelatedDocsValidator
         Dim bNewValues As Boolean = False
-        Dim sYearField As String
-        Dim sNumField As String
-        Dim sBookField As String
-        Dim sPageField As String
+        Dim sYear As String
+        Dim sNum As String
+        Dim sBook As String
+        Dim sPage As String
 
         Dim vo As Domain.RelatedDocument
 
@@ -2364,28 +2362,28 @@ Module modMain
             relatedDocValidator.setDocID(iDocID)
 
 
-            sNumField = GlobalMethods.GetDataField(dataReader, relatedDocNumField)
-            sYearField = GlobalMethods.GetDataField(dataReader, relatedDocYearField)
+            sNum = GlobalMethods.GetDataField(dataReader, relatedDocNumField)
+            sYear = GlobalMethods.GetDataField(dataReader, relatedDocYearField)
 
             ' Year and number are joined with no separator, so year "95" and number "00123" give
             ' "9500123". With no year, the number is used alone.
-            If Not String.IsNullOrWhiteSpace(sYearField) Then
-                relatedDocValidator.setRelatedDocNumber(sYearField & sNumField, True, logs, Nothing)
+            If Not String.IsNullOrWhiteSpace(sYear) Then
+                relatedDocValidator.setRelatedDocNumber(sYear & sNum, True, logs, Nothing)
                 bNewValues = True
-            ElseIf Not String.IsNullOrWhiteSpace(sNumField) Then
-                relatedDocValidator.setRelatedDocNumber(sNumField, True, logs, Nothing)
+            ElseIf Not String.IsNullOrWhiteSpace(sNum) Then
+                relatedDocValidator.setRelatedDocNumber(sNum, True, logs, Nothing)
                 bNewValues = True
             End If
 
-            sBookField = GlobalMethods.GetDataField(dataReader, relatedBook1Field)
-            sPageField = GlobalMethods.GetDataField(dataReader, relatedPage1Field)
+            sBook = GlobalMethods.GetDataField(dataReader, relatedBook1Field)
+            sPage = GlobalMethods.GetDataField(dataReader, relatedPage1Field)
 
 
             ' Book and page are set together whenever either has a value, so a page with no book
             ' still stores an empty book.
-            If Not String.IsNullOrWhiteSpace(sBookField) Or Not String.IsNullOrWhiteSpace(sPageField) Then
-                relatedDocValidator.setRelatedBook(sBookField)
-                relatedDocValidator.setRelatedPage(sPageField)
+            If Not String.IsNullOrWhiteSpace(sBook) Or Not String.IsNullOrWhiteSpace(sPage) Then
+                relatedDocValidator.setRelatedBook(sBook)
+                relatedDocValidator.setRelatedPage(sPage)
                 bNewValues = True
             End If
 
@@ -2832,13 +2830,13 @@ Module modMain
     ''' and the move, copy and store rules match the single-image overload.
     ''' </summary>
     Public Sub SetAndMoveImages(ByVal imagesList As List(Of Domain.Image), ByVal srcFileVal As Integer, ByVal srcPath As String, ByVal destPath As String, ByVal sqlDestConnection As SqlConnection, ByVal copyMoveType As GlobalMethods.CopyOrMoveImage)
-        Dim iImageMinusSrcFileVal As Integer = srcFileVal - 1
+        Dim iSrcFileNum As Integer = srcFileVal - 1
         For Each image As Domain.Image In imagesList
-            iImageMinusSrcFileVal += 1
+            iSrcFileNum += 1
 
             ' The counter advances before the existence check, so a missing file still uses up its
             ' number and later images keep their positions.
-            Dim sImageFile As String = iImageMinusSrcFileVal.ToString().PadLeft(8, "0"c) & ".tif"
+            Dim sImageFile As String = iSrcFileNum.ToString().PadLeft(8, "0"c) & ".tif"
             Dim iDocID As Integer = image.DocID
             Dim docRelativePath As String = image.RelativePath
             Dim iPageNumber As Integer = image.PageNumber
