@@ -675,17 +675,15 @@ Partial Public Module GlobalMethods
     ''' <returns>Value of the field</returns>
     Public Function GetDataFieldAsDecimal(ByVal dataReader As OleDbDataReader, ByVal fieldName As String, ByRef logs As List(Of ConversionStorage.Domain.ConversionLog), _
                                     ByVal logTemplate As ConversionStorage.Domain.ConversionLog) As Decimal?
-        ' Direct assignment comes first; on failure CStr turns the value into text for
-        ' ParseDecimal, which logs input it cannot read.
+        ' Direct assignment comes first; on failure the value is passed as text to ParseDecimal,
+        ' which logs input it cannot read.
         GetDataFieldAsDecimal = Nothing
         If Not String.IsNullOrWhiteSpace(fieldName) Then
             If Not IsDBNull(dataReader.Item(fieldName)) Then
                 Try 'assume the value is a decimal
                     GetDataFieldAsDecimal = dataReader.Item(fieldName)
                 Catch ex As Exception
-                    Dim val As Object = dataReader.Item(fieldName)
-
-                    GetDataFieldAsDecimal = ParseDecimal(CStr(val), fieldName, logs, logTemplate)
+                    GetDataFieldAsDecimal = ParseDecimal(dataReader.Item(fieldName), fieldName, logs, logTemplate)
                 End Try
 
             End If
@@ -702,9 +700,7 @@ Partial Public Module GlobalMethods
                 Try 'assume the value is a decimal
                     GetDataFieldAsDecimal = dataReader.Item(fieldName)
                 Catch ex As Exception
-                    Dim val As Object = dataReader.Item(fieldName)
-
-                    GetDataFieldAsDecimal = ParseDecimal(CStr(val), fieldName, logs, logTemplate)
+                    GetDataFieldAsDecimal = ParseDecimal(dataReader.Item(fieldName), fieldName, logs, logTemplate)
                 End Try
 
             End If

@@ -607,13 +607,11 @@ Partial Public Class frmMain
     Public Sub CreateDocCountReport()
         Dim sdestinationDatabaseServer As String
         Dim sdestinationDatabaseName As String
-        Dim comm As SqlCommand
         Dim dbConn As New SqlConnection
         Dim localLogFolder As String
 
         sdestinationDatabaseServer = Me.txtDestSql.Text
         sdestinationDatabaseName = Me.txtDestDatabase.Text
-        comm = New SqlCommand
         localLogFolder = Me.txtLogFolder.Text
 
         ' The placeholders are replaced with the text box contents as typed, database first and
@@ -639,13 +637,11 @@ Partial Public Class frmMain
     Public Sub CreateMarriageLicenseReport()
         Dim sdestinationDatabaseServer As String
         Dim sdestinationDatabaseName As String
-        Dim comm As SqlCommand
         Dim dbConn As New SqlConnection
         Dim localLogFolder As String
 
         sdestinationDatabaseServer = txtDestSql.Text()
         sdestinationDatabaseName = txtDestDatabase.Text()
-        comm = New SqlCommand
         localLogFolder = txtLogFolder.Text()
 
         ' This uses the same destination connection string as CreateDocCountReport. Only the
@@ -666,13 +662,11 @@ Partial Public Class frmMain
     Public Sub CreateTitlesReport()
         Dim sDestinationDatabaseServer As String
         Dim sDestinationDatabaseName As String
-        Dim comm As SqlCommand
         Dim dbConn As New SqlConnection
         Dim localLogFolder As String
 
         sDestinationDatabaseServer = txtDestSql.Text()
         sDestinationDatabaseName = txtDestDatabase.Text()
-        comm = New SqlCommand
         localLogFolder = txtLogFolder.Text()
 
         ' This uses the same destination connection string as CreateDocCountReport. Only the
@@ -692,13 +686,11 @@ Partial Public Class frmMain
     Public Sub CreateConversionReport()
         Dim sDestinationDatabaseServer As String
         Dim sDestinationDatabaseName As String
-        Dim comm As SqlCommand
         Dim dbConn As New SqlConnection
         Dim localLogFolder As String
 
         sDestinationDatabaseServer = txtDestSql.Text()
         sDestinationDatabaseName = txtDestDatabase.Text()
-        comm = New SqlCommand
         localLogFolder = txtLogFolder.Text()
 
         ' This uses the same destination connection string as CreateDocCountReport. Only the
@@ -721,12 +713,10 @@ Partial Public Class frmMain
 
         Dim sDestinationDatabaseServer As String
         Dim sDestinationDatabaseName As String
-        Dim comm As SqlCommand
         Dim dbConn As New SqlConnection
 
         sDestinationDatabaseServer = txtDestSql.Text()
         sDestinationDatabaseName = txtDestDatabase.Text()
-        comm = New SqlCommand
 
         dbConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", sDestinationDatabaseName), "[server]", sDestinationDatabaseServer)
 

@@ -1141,9 +1141,9 @@ Module modMain
     End Sub
 
     ''' <summary>
-    ''' Reads every column of customersTable and passes each row to ProcessCustomers. Here the
-    ''' reader is cast explicitly to the provider's own reader type, so this stage runs against
-    ''' either an OLE DB or an ODBC source.
+    ''' Reads every column of customersTable and passes each row to ProcessCustomers. The command
+    ''' and its reader are late-bound, so this stage runs against either an OLE DB or an ODBC
+    ''' source.
     ''' </summary>
     Public Sub ConvertCustomers(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
 
@@ -1179,28 +1179,12 @@ Module modMain
         ' customer it stores.
         Dim customerLogs As New List(Of Domain.ConversionLog)
         Dim drSrc
-        If frmMain.radDb.Checked Then
-            drSrc = DirectCast(objSrcCmd.executeReader, OleDbDataReader)
+        drSrc = objSrcCmd.executeReader
 
-        Else
-            drSrc = DirectCast(objSrcCmd.executeReader, OdbcDataReader)
-
-        End If
-
-
-        If frmMain.radDb.Checked Then
-            Do While CType(drSrc, OleDbDataReader).Read
-                aStatus.incrementCount()
-                ProcessCustomers(drSrc, sqlDestConnection, aStatus, customerLogs)
-            Loop
-
-        Else
-            Do While CType(drSrc, OdbcDataReader).Read
-                aStatus.incrementCount()
-                ProcessCustomers(drSrc, sqlDestConnection, aStatus, customerLogs)
-            Loop
-
-        End If
+        Do While drSrc.Read
+            aStatus.incrementCount()
+            ProcessCustomers(drSrc, sqlDestConnection, aStatus, customerLogs)
+        Loop
 
         drSrc.Close()
         objSrcCmd.Dispose()
@@ -1401,8 +1385,6 @@ Module modMain
         Dim sSrcSQL As String
         Dim objSrcDataTable As New DataTable
 
-
-        Dim mapCodeNum As Integer = 0
         Dim dict As New Dictionary(Of String, String)
 
 
@@ -1415,13 +1397,9 @@ Module modMain
         Dim dr As OdbcDataReader = odbcSrcCommand.ExecuteReader
         Dim newCode As String = String.Empty
         Dim oldCode As String = String.Empty
-        mapCodeNum = 0
         While dr.Read
-            mapCodeNum += 1
-            oldCode = ""
-            newCode = ""
-            oldCode = CType(dr.Item("OldCode"), String)
-            newCode = CType(dr.Item("NewCode"), String)
+            oldCode = dr.Item("OldCode")
+            newCode = dr.Item("NewCode")
             dict.Add(oldCode, newCode)
         End While
         dr.Close()
@@ -2096,8 +2074,7 @@ Module modMain
             partiesValidator.setPartyType(partyType)
             partiesValidator.setDocID(iDocID)
 
-            Dim vo As New Domain.Party()
-            vo = partiesValidator.Validate
+            Dim vo As Domain.Party = partiesValidator.Validate
 
             ' When Validate returns Nothing, nothing is stored for the row and no log entry is
             ' written.
@@ -2206,7 +2183,6 @@ Module modMain
 
         Dim sectionLog As New ConversionStorage.Domain.ConversionLog With {.ConversionSection = GlobalMethods.ConversionSections.Legals.ToString()}
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
-        Dim convlogwriter As New ConversionLogWriter(GlobalMethods.ConversionSections.Documents)
         ' Could have more than one document with the same linking key so connect it to the last document on the list
         Dim sDocLinkKey As String = String.Empty
 
@@ -2388,7 +2364,6 @@ Module modMain
             End If
 
             If bNewValues = True Then
-                vo = New Domain.RelatedDocument()
                 vo = relatedDocValidator.Validate()
 
                 'Determine if the RelatedDoc value is actually a document number
@@ -2497,7 +2472,7 @@ Module modMain
         objDestCmd.CommandText = sSrcSQL
         ' If resource_path is missing, ExecuteScalar returns Nothing and the concatenation yields
         ' just "\Images\".
-        destPath = CType(objDestCmd.ExecuteScalar & "\Images\", String)
+        destPath = objDestCmd.ExecuteScalar & "\Images\"
 
         ' Pick the source image table for the selected department
         Select Case sImageDept
@@ -2684,8 +2659,7 @@ Module modMain
 
             imageValidator.setRelativePath(docRelativePath)
 
-            Dim validatedImage As New Domain.Image
-            validatedImage = imageValidator.Validate
+            Dim validatedImage As Domain.Image = imageValidator.Validate
 
             If Not IsNothing(validatedImage) Then
                 imagesList.Add(validatedImage)
@@ -2731,8 +2705,7 @@ Module modMain
 
 
                         imageValidatorSplit.setRelativePath(docRelativePath)
-                        Dim validatedImageSplit As New Domain.Image
-                        validatedImageSplit = imageValidatorSplit.Validate
+                        Dim validatedImageSplit As Domain.Image = imageValidatorSplit.Validate
 
                         If Not IsNothing(validatedImageSplit) Then
                             SetAndMoveImages(validatedImageSplit, sImagePath, destPath & docRelativePath, sqlDestConnection, copyMoveType)
@@ -2768,7 +2741,6 @@ Module modMain
     Public Sub SetAndMoveImages(ByVal image As Domain.Image, ByVal srcPath As String, ByVal destPath As String, ByVal sqlDestConnection As SqlConnection, ByVal copyMoveType As GlobalMethods.CopyOrMoveImage)
         Dim sImageFile As String = image.FileName
         Dim iDocID As Integer = image.DocID
-        Dim docRelativePath As String = image.RelativePath
         Dim iPageNumber As Integer = image.PageNumber
         Dim destFileName As String = image.FileName
 
@@ -2838,7 +2810,6 @@ Module modMain
             ' number and later images keep their positions.
             Dim sImageFile As String = iSrcFileNum.ToString().PadLeft(8, "0"c) & ".tif"
             Dim iDocID As Integer = image.DocID
-            Dim docRelativePath As String = image.RelativePath
             Dim iPageNumber As Integer = image.PageNumber
             Dim destFileName As String = image.FileName
 
